@@ -85,16 +85,16 @@ Public Class WebDavTest
     End Sub
 
     <Fact>
-    Public Sub TokenErratoECartellaMancanteFalliscono()
+    Public Sub CartellaMancanteETokenErratoFalliscono()
+        Using client As New WebDavClient(server.Link, ServerWebDav.Utente, ServerWebDav.Password)
+            Assert.Contains("404", Assert.ThrowsAny(Of Exception)(Function() client.ListaContenuto("manca")).Message)
+        End Using
         Using client As New WebDavClient(server.Link, ServerWebDav.Utente, "sbagliata")
             Dim cronometro As Stopwatch = Stopwatch.StartNew()
             Dim errore As Exception = Assert.ThrowsAny(Of Exception)(Function() client.ListaContenuto(""))
             Assert.Contains("401", errore.Message)
-            ' Un 4xx non viene ritentato.
+            ' Un 4xx non viene ritentato, e il nuovo tentativo attenderebbe un secondo.
             Assert.True(cronometro.Elapsed < TimeSpan.FromSeconds(1), "errore non immediato")
-        End Using
-        Using client As New WebDavClient(server.Link, ServerWebDav.Utente, ServerWebDav.Password)
-            Assert.Contains("404", Assert.ThrowsAny(Of Exception)(Function() client.ListaContenuto("manca")).Message)
         End Using
     End Sub
 End Class
