@@ -95,8 +95,8 @@ Public Module ImpostazioniUtente
                     ' A single value that fails to convert makes the whole restore return False.
                     ' Values assigned before that failure stay set when Upgrade() runs.
                     My.Settings(nome) = If(proprieta.PropertyType Is GetType(DateTime), _
-                                           CType(DateTime.Parse(elemento.Value, Globalization.CultureInfo.InvariantCulture, _
-                                                                Globalization.DateTimeStyles.RoundtripKind), Object), _
+                                           DateTime.Parse(elemento.Value, Globalization.CultureInfo.InvariantCulture, _
+                                                          Globalization.DateTimeStyles.RoundtripKind), _
                                            Convert.ChangeType(elemento.Value, proprieta.PropertyType, _
                                                               Globalization.CultureInfo.InvariantCulture))
                 End If
