@@ -24,11 +24,11 @@ Public Class WebDavClient
     Public Sub New(baseUrl As String, utente As String, token As String)
         ' The trailing slash makes the base act as a folder, so relative paths are appended to it
         ' rather than replacing its last segment.
-        Dim p As String = baseUrl.Trim()
-        If Not p.EndsWith("/") Then
-            p &= "/"
+        Dim url As String = baseUrl.Trim()
+        If Not url.EndsWith("/") Then
+            url &= "/"
         End If
-        baseUri = New Uri(p)
+        baseUri = New Uri(url)
         client = New HttpClient()
         ' Outer limit only; the per-call timeouts of 15 and 30 seconds are shorter and fire first.
         client.Timeout = TimeSpan.FromMinutes(2)
@@ -42,8 +42,8 @@ Public Class WebDavClient
     ''' </summary>
     Private Function CombinaUrl(percorsoRelativo As String) As Uri
         Dim segmenti As String() = percorsoRelativo.Replace("\", "/").Split("/"c)
-        Dim espressi = segmenti.Where(Function(s) s <> "").Select(Function(s) Uri.EscapeDataString(s))
-        Return New Uri(baseUri, String.Join("/", espressi))
+        Dim codificati = segmenti.Where(Function(s) s <> "").Select(Function(s) Uri.EscapeDataString(s))
+        Return New Uri(baseUri, String.Join("/", codificati))
     End Function
 
     ''' <summary>
@@ -123,19 +123,19 @@ Public Class WebDavClient
             ' Relative to the requested folder. With depth infinity, "/dav/docs/a/b.txt" under
             ' "/dav/docs" gives "a/b.txt" and Nome "b.txt".
             Dim relativo As String = pathVoce.Substring(cartellaNormalizzata.Length).TrimStart("/"c)
-            Dim modificaNullable As DateTime? = Nothing
+            Dim ultimaModifica As DateTime? = Nothing
 
             Dim lastModElem As XElement = resp.Descendants().FirstOrDefault(Function(e) e.Name.LocalName = "getlastmodified")
             Dim dt As DateTime
             If lastModElem IsNot Nothing AndAlso DateTime.TryParse(lastModElem.Value, CultureInfo.InvariantCulture, DateTimeStyles.None, dt) Then
-                modificaNullable = dt
+                ultimaModifica = dt
             End If
 
             risultati.Add(New VoceWebDav With {
                 .Nome = nome,
                 .PercorsoRelativo = relativo,
                 .IsCartella = isCartella,
-                .UltimaModifica = modificaNullable
+                .UltimaModifica = ultimaModifica
             })
         Next
 
