@@ -16,8 +16,8 @@ Imports System.Web.Script.Serialization
 Public Module Aggiornamenti
 
     Private Const Editore As String = "ELROLIX CALNONIX"
-    Public ReadOnly UrlLatest As String = If(Configuration.ConfigurationManager.AppSettings("UrlAggiornamenti"), "https://aggiornamenti.example/gestione-letture/download/") & "latest.json"
     Private ReadOnly PrefissoAmmesso As String = If(Configuration.ConfigurationManager.AppSettings("UrlAggiornamenti"), "https://aggiornamenti.example/gestione-letture/download/")
+    Public ReadOnly UrlLatest As String = PrefissoAmmesso & "latest.json"
 
     Private ReadOnly GenericVerifyV2 As New Guid("00AAC56B-CD44-11d0-8CC2-00C04FC295EE")
 
