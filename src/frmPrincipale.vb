@@ -3,7 +3,6 @@ Imports System.IO
 Public Class frmPrincipale
     Private Const FORNITURA_GAS As String = "GAS"
     Private Const FORNITURA_POWER As String = "POWER"
-    Private Const MODALITA_WEBDAV As String = "WebDav"
 
     Private Sub frmPrincipale_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         cmbFornitura.Items.Clear()
@@ -25,7 +24,7 @@ Public Class frmPrincipale
     Private Function CreaClient() As WebDavClient
         Dim gas As Boolean = cmbFornitura.SelectedItem.ToString() = FORNITURA_GAS
         ' Come in frmSettaggio, ogni modalità diversa da WebDav vale Locale.
-        If If(gas, My.Settings.Modalita_gas, My.Settings.Modalita_power) <> MODALITA_WEBDAV Then
+        If If(gas, My.Settings.Modalita_gas, My.Settings.Modalita_power) <> frmSettaggio.MODALITA_WEBDAV Then
             MessageBox.Show($"La fornitura {cmbFornitura.SelectedItem} è impostata su Locale.", Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
             Return Nothing
         End If

@@ -1,6 +1,6 @@
 Public Class frmSettaggio
     Private Const MODALITA_LOCALE As String = "Locale"
-    Private Const MODALITA_WEBDAV As String = "WebDav"
+    Friend Const MODALITA_WEBDAV As String = "WebDav"
 
     Private Sub frmSettaggio_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         cmbModalitaGas.Items.Clear()
